@@ -13,6 +13,37 @@ Partial Class ExpList
 
     End Sub
 
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+    End Sub
+
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.m_components = New System.ComponentModel.Container
+        Me.m_items = New ExpListItemCollection(Me)
+        Me.m_columns = New ExpListColumnCollection(Me)
+        Me.m_selectedItems = New SelectedExpListItemCollection(Me)
+        ' Under Mono the typed collections keep lists of their own. Made the list view's own
+        ' fields, what is added through them shows. Where the fields don't exist nothing changes.
+        Dim fieldFlags As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
+        Dim itemsField As System.Reflection.FieldInfo = GetType(ListView).GetField("items", fieldFlags)
+        If Not IsNothing(itemsField) Then itemsField.SetValue(Me, Me.m_items)
+        Dim columnsField As System.Reflection.FieldInfo = GetType(ListView).GetField("columns", fieldFlags)
+        If Not IsNothing(columnsField) Then columnsField.SetValue(Me, Me.m_columns)
+        Me.rm = New System.Resources.ResourceManager("ExplorerControls.ControlStrings", GetType(ExpList).Assembly)
+        Me.m_filter = New String() {""}
+        Me.m_sortColumn = -1
+        Me.AllowDrop = True
+        SetupImageList()
+        ' SetupContextMenu also makes the default context menu the current one.
+        SetupContextMenu()
+        AddHandler Me.ItemActivate, AddressOf lv1_ItemActivate
+    End Sub
+
     Private m_components As System.ComponentModel.IContainer
     Friend WithEvents columnContextMenu As System.Windows.Forms.ContextMenu
     Friend WithEvents sortMenu As System.Windows.Forms.MenuItem

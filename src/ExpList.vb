@@ -574,6 +574,8 @@ Public Class ExpList
 
     Private Sub SetupContextMenu()
 
+        ' Where the default menu is the one shown, the rebuilt one is shown instead.
+        Dim showsDefault As Boolean = m_currentContextMenu Is m_defaultContextMenu
         m_defaultContextMenu = New ContextMenu
         columnContextMenu = New ContextMenu
 
@@ -638,6 +640,21 @@ Public Class ExpList
         m_details.RadioCheck = True
         m_list.RadioCheck = True
         m_icons.RadioCheck = True
+
+        ' The columns' entries move into the rebuilt menus, with texts of the current language.
+        For Each column As ExpListColumn In New ExpListColumn() {m_columnHeaderName, m_columnHeaderSize, _
+                m_columnHeaderType, m_columnHeaderFreeSpace, m_columnHeaderModifyDate, _
+                m_columnHeaderCreatedDate, m_columnHeaderPath}
+            If Not IsNothing(column) Then column.SetupMenuItems()
+        Next
+        For Each column As ExpListColumn In Columns
+            sortMenu.MenuItems.Add(column.Index, column.SortMenuItem)
+        Next
+        If showsDefault Then
+            Me.ContextMenu = m_defaultContextMenu
+        Else
+            Me.ContextMenu = m_currentContextMenu
+        End If
 
     End Sub
 
