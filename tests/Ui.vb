@@ -1,0 +1,28 @@
+Imports System.Reflection
+
+''' <summary>
+''' Raises what a user's mouse or keys raise: the controls' protected On... methods.
+''' </summary>
+Public Module Ui
+    Public Sub Raise(ByVal target As Object, ByVal method As String, ByVal e As EventArgs)
+        Dim t As Type = target.GetType()
+        Dim m As MethodInfo = Nothing
+        Do While IsNothing(m)
+            m = t.GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+            t = t.BaseType
+        Loop
+        m.Invoke(target, New Object() {e})
+    End Sub
+
+    ''' <summary>
+    ''' A shown Browser in a form, on the folder given.
+    ''' </summary>
+    Public Function ShowBrowser(ByVal form As Form, ByVal folder As String) As Browser
+        Dim b As New Browser
+        b.Dock = DockStyle.Fill
+        form.Controls.Add(b)
+        form.Show()
+        Assert.True(b.SelectFolder(New CShItem(folder)))
+        Return b
+    End Function
+End Module
