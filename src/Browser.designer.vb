@@ -100,7 +100,7 @@ Partial Class Browser
         Me.expCB.MaxDropDownItems = 20
         Me.expCB.Name = "expCB"
         Me.expCB.ShowHiddenFolders = True
-        Me.expCB.Size = New System.Drawing.Size(300, 24)
+        Me.expCB.Size = New System.Drawing.Size(228, 24)
         Me.expCB.TabIndex = 0
         '
         'pnlList
@@ -134,9 +134,9 @@ Partial Class Browser
         Me.pnlButtons.Controls.Add(Me.btnNew)
         Me.pnlButtons.Controls.Add(Me.btnView)
         Me.pnlButtons.Dock = System.Windows.Forms.DockStyle.Right
-        Me.pnlButtons.Location = New System.Drawing.Point(300, 0)
+        Me.pnlButtons.Location = New System.Drawing.Point(228, 0)
         Me.pnlButtons.Name = "pnlButtons"
-        Me.pnlButtons.Size = New System.Drawing.Size(88, 24)
+        Me.pnlButtons.Size = New System.Drawing.Size(160, 24)
         Me.pnlButtons.TabIndex = 1
         Me.pnlButtons.TabStop = True
         '
@@ -148,7 +148,7 @@ Partial Class Browser
         Me.btnBack.HighlightHoverColor = System.Drawing.Color.DarkGray
         Me.btnBack.HoverColor = System.Drawing.Color.Silver
         Me.btnBack.Image = CType(resources.GetObject("btnBack.Image"), System.Drawing.Image)
-        Me.btnBack.Location = New System.Drawing.Point(-52, 0)
+        Me.btnBack.Location = New System.Drawing.Point(20, 0)
         Me.btnBack.Name = "btnBack"
         Me.btnBack.Size = New System.Drawing.Size(23, 23)
         Me.btnBack.TabIndex = 0
@@ -161,7 +161,7 @@ Partial Class Browser
         Me.btnFoward.HighlightHoverColor = System.Drawing.Color.DarkGray
         Me.btnFoward.HoverColor = System.Drawing.Color.Silver
         Me.btnFoward.Image = CType(resources.GetObject("btnFoward.Image"), System.Drawing.Image)
-        Me.btnFoward.Location = New System.Drawing.Point(-28, 0)
+        Me.btnFoward.Location = New System.Drawing.Point(44, 0)
         Me.btnFoward.Name = "btnFoward"
         Me.btnFoward.Size = New System.Drawing.Size(23, 23)
         Me.btnFoward.TabIndex = 1
@@ -174,7 +174,7 @@ Partial Class Browser
         Me.btnUpOne.HighlightHoverColor = System.Drawing.Color.DarkGray
         Me.btnUpOne.HoverColor = System.Drawing.Color.Silver
         Me.btnUpOne.Image = CType(resources.GetObject("btnUpOne.Image"), System.Drawing.Image)
-        Me.btnUpOne.Location = New System.Drawing.Point(-4, 0)
+        Me.btnUpOne.Location = New System.Drawing.Point(68, 0)
         Me.btnUpOne.Name = "btnUpOne"
         Me.btnUpOne.Size = New System.Drawing.Size(23, 23)
         Me.btnUpOne.TabIndex = 2
@@ -183,7 +183,7 @@ Partial Class Browser
         '
         Me.Label1.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.Label1.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-        Me.Label1.Location = New System.Drawing.Point(21, 2)
+        Me.Label1.Location = New System.Drawing.Point(93, 2)
         Me.Label1.Name = "Label1"
         Me.Label1.Size = New System.Drawing.Size(2, 19)
         Me.Label1.TabIndex = 3
@@ -196,7 +196,7 @@ Partial Class Browser
         Me.btnNew.HighlightHoverColor = System.Drawing.Color.DarkGray
         Me.btnNew.HoverColor = System.Drawing.Color.Silver
         Me.btnNew.Image = CType(resources.GetObject("btnNew.Image"), System.Drawing.Image)
-        Me.btnNew.Location = New System.Drawing.Point(23, 0)
+        Me.btnNew.Location = New System.Drawing.Point(95, 0)
         Me.btnNew.Name = "btnNew"
         Me.btnNew.Size = New System.Drawing.Size(23, 23)
         Me.btnNew.TabIndex = 4
@@ -209,7 +209,7 @@ Partial Class Browser
         Me.btnView.HighlightHoverColor = System.Drawing.Color.DarkGray
         Me.btnView.HoverColor = System.Drawing.Color.Silver
         Me.btnView.Image = CType(resources.GetObject("btnView.Image"), System.Drawing.Image)
-        Me.btnView.Location = New System.Drawing.Point(47, 0)
+        Me.btnView.Location = New System.Drawing.Point(119, 0)
         Me.btnView.Name = "btnView"
         Me.btnView.Size = New System.Drawing.Size(40, 23)
         Me.btnView.TabIndex = 4
