@@ -871,6 +871,7 @@ Public Class Browser
                     For i = i To dsState.Tables("Folders").Rows.Count - 1
                         Dim nextString As String
                         Try
+                            NextFolder = Nothing
                             nextString = CStr(dsState.Tables("Folders").Rows(i).Item(0))
                             Dim x As CShItem
 
@@ -1011,6 +1012,7 @@ Public Class Browser
                         ' Continues from the first unmatched position that Exit For left in i.
                         For i = i To sel.Length
                             Try
+                                NextFolder = Nothing
                                 nextString = CStr(sel(sel.Length - i))
                                 Dim x As CShItem
 
@@ -1119,6 +1121,7 @@ Public Class Browser
     'Selects the UpOne folder of the current selected one in the ComboBox
     Public Sub UpOne()
         Dim f As ExpComboItem = expCB.SelectedFolder.Parent
+        If IsNothing(f) Then Exit Sub
         expCB.SelectedIndex = expCB.Items.IndexOf(f)
     End Sub
 

@@ -11,6 +11,10 @@ Public Class ExpCombo
     Private m_showHiddenFolders As Boolean
     Private m_rootDirectory As ExpTree.StartDir = ExpTree.StartDir.Desktop
     Private m_startUpDirectory As ExpTree.StartDir = ExpTree.StartDir.Personal
+    ''' <summary>
+    ''' Set while AddItem puts the selection back on its item; no change is reported then.
+    ''' </summary>
+    Private m_quiet As Boolean
 
 #Region "Properties"
     <Category("Options"), Description("Show the full path of the selected folder.")> _
@@ -113,7 +117,15 @@ Public Class ExpCombo
     ''' </summary>
     Public Sub AddItem(ByVal item As ExpComboItem, ByVal underParent As Boolean)
         If underParent Then
+            Dim selected As Object = MyBase.SelectedItem
             Items.Insert(Items.IndexOf(item.Parent) + 1, item)
+            ' Mono keeps the selected index, not the selected item, when an item is put above it:
+            ' the selection goes back to its item quietly, as the selected folder did not change.
+            If Not IsNothing(selected) And MyBase.SelectedItem IsNot selected Then
+                m_quiet = True
+                SelectedIndex = Items.IndexOf(selected)
+                m_quiet = False
+            End If
         Else
             Items.Add(item)
         End If
@@ -180,6 +192,10 @@ Public Class ExpCombo
             FillCombo(New CShItem(CType(m_rootDirectory, ShellDll.CSIDL)), True)
             If Not SelectFolder(New CShItem(CType(m_startUpDirectory, ShellDll.CSIDL))) Then SelectedIndex = 0
         End If
+    End Sub
+
+    Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
+        If Not m_quiet Then MyBase.OnSelectedIndexChanged(e)
     End Sub
 
     Protected Overrides Sub OnDrawItem(ByVal e As DrawItemEventArgs)
