@@ -1121,7 +1121,6 @@ Public Class Browser
     'Selects the UpOne folder of the current selected one in the ComboBox
     Public Sub UpOne()
         Dim f As ExpComboItem = expCB.SelectedFolder.Parent
-        If IsNothing(f) Then Exit Sub
         expCB.SelectedIndex = expCB.Items.IndexOf(f)
     End Sub
 

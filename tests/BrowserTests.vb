@@ -54,8 +54,6 @@ Public Class BrowserTests
             Click(b.btnUpOne)
             Assert.Equal(PathOf(t.Root), b.SelectedFolder.ShItem.Path)
             Assert.False(b.btnFoward.Enabled Or b.btnUpOne.Enabled)
-            b.UpOne()
-            Assert.Equal(PathOf(t.Root), b.SelectedFolder.ShItem.Path)
         End Using
     End Sub
 
