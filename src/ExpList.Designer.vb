@@ -31,7 +31,13 @@ Partial Class ExpList
         ' fields, what is added through them shows. Where the fields don't exist nothing changes.
         Dim fieldFlags As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
         Dim itemsField As System.Reflection.FieldInfo = GetType(ListView).GetField("items", fieldFlags)
-        If Not IsNothing(itemsField) Then itemsField.SetValue(Me, Me.m_items)
+        If Not IsNothing(itemsField) Then
+            ' The list view hears of changes to its items (a cleared selection among them) through
+            ' the Changed handler it gave its first collection.
+            Dim changedField As System.Reflection.FieldInfo = GetType(ListView.ListViewItemCollection).GetField("Changed", fieldFlags)
+            If Not IsNothing(changedField) Then changedField.SetValue(Me.m_items, changedField.GetValue(itemsField.GetValue(Me)))
+            itemsField.SetValue(Me, Me.m_items)
+        End If
         Dim columnsField As System.Reflection.FieldInfo = GetType(ListView).GetField("columns", fieldFlags)
         If Not IsNothing(columnsField) Then columnsField.SetValue(Me, Me.m_columns)
         Me.rm = New System.Resources.ResourceManager("ExplorerControls.ControlStrings", GetType(ExpList).Assembly)
