@@ -786,7 +786,7 @@ Public Class ExpList
         End If
 
         ' Group assignments are tied to item positions, so groups are removed before the insert
-        ' and rebuilt from m_sortColumn afterwards.
+        ' and rebuilt from the grouping column afterwards.
         Dim isInGroups As Boolean = m_showInGroups.Checked
         If isInGroups Then ClearGroups()
 
@@ -797,7 +797,7 @@ Public Class ExpList
         Items.Add(itemToAdd)
         ' Hidden items that are shown at all are drawn in the Cut state, so they appear dimmed.
         If item.IsHidden Then itemToAdd.State = ExpListItemState.Cut
-        If isInGroups Then GroupByColumn(m_sortColumn)
+        If isInGroups Then GroupByColumn(m_groupingColumn)
 
         If hadParent Then Me.Parent.Cursor = oldCursor
 
@@ -813,8 +813,7 @@ Public Class ExpList
 
     Public Sub AddItems(ByVal items As ArrayList)
 
-        ' Filtering runs first, so ItemsAdded below reports the filtered list. That list still
-        ' contains any hidden items skipped in the loop.
+        ' Filtering runs first; ItemsAdded below reports only the items the loop added.
         items = Filter(items)
 
         Dim oldCursor As Cursor = Me.Cursor
@@ -828,26 +827,26 @@ Public Class ExpList
         If isInGroups Then ClearGroups()
        
         Dim newItem As ExpListItem
+        Dim added As New ArrayList
         For Each shItem As CShItem In items
             If shItem.IsHidden And Not m_showHiddenFiles Then Continue For
             If shItem.IsFolder And m_filesOnly Then
                 AddFilesFromFolder(shItem)
-                EndUpdate()
-                If hadParent Then Me.Parent.Cursor = oldCursor
-                Return
+                Continue For
             End If
 
             newItem = New ExpListItem(shItem)
             newItem.ImageIndex = newItem.IconIndex
             newItem.SetItemText(Columns)
             Me.Items.Add(newItem)
+            added.Add(shItem)
             If shItem.IsHidden Then newItem.State = ExpListItemState.Cut
         Next
 
-        If isInGroups Then GroupByColumn(m_sortColumn)
+        If isInGroups Then GroupByColumn(m_groupingColumn)
         If hadParent Then Me.Parent.Cursor = oldCursor
 
-        RaiseEvent ItemsAdded(Me, New ExpListItemsAddedEventArgs(items))
+        RaiseEvent ItemsAdded(Me, New ExpListItemsAddedEventArgs(added))
 
         EndUpdate()
     End Sub
@@ -891,6 +890,7 @@ Public Class ExpList
                     If cSI.GetFileName.ToLower.Substring(cSI.GetFileName.LastIndexOf("."c) + 1) = _
                     m_filter(i).ToLower.Substring(m_filter(i).LastIndexOf("."c) + 1).Trim Then
                         scaledItems.Add(cSI)
+                        Exit For
                     End If
                 Next
                 Dim fi As System.IO.FileInfo = Nothing
@@ -1083,7 +1083,7 @@ Public Class ExpList
 
         BeginUpdate()
 
-        RaiseEvent BeforeSort(Me, New ExpListSortEventArgs(m_sortOrder, Columns(columnIndex)))
+        RaiseEvent BeforeSort(Me, New ExpListSortEventArgs(order, Columns(columnIndex)))
         Dim i As Integer
         For i = 0 To Columns.Count - 1
             Dim col As ExpListColumn = Columns(i)
@@ -1453,6 +1453,7 @@ Public Class ExpList
         'so i just went about it another way by using sendmessage to change the drawing style
 
         Dim col As ExpListColumn = Columns(columnIndex)
+        m_groupingColumn = columnIndex
         Dim colType As ExpListColumnType = col.ColumnType
 
         Dim groupNames As New ArrayList
@@ -1508,10 +1509,11 @@ Public Class ExpList
     Public Sub ClearGroups()
 
         SendMessage(Me.Handle, LVM_REMOVEALLGROUPS, 0, 0)
-        ' m_sortColumn must be a valid column index here. Columns(m_sortColumn) is read without a
-        ' range check.
-        Me.ListViewItemSorter = New ExpListComparer(Columns(m_sortColumn), m_sortOrder, True, False)
-        Me.Sort()
+        ' A list never sorted keeps the order of its groups.
+        If m_sortColumn > -1 Then
+            Me.ListViewItemSorter = New ExpListComparer(Columns(m_sortColumn), m_sortOrder, True, False)
+            Me.Sort()
+        End If
         m_showInGroups.Checked = False
         Me.Refresh()
 
