@@ -64,6 +64,7 @@ Public Class ExpListTests
             list.AddItems(New ArrayList({New CShItem(tf.PathOf("alpha")), New CShItem(tf.PathOf(".hidden")), New CShItem(tf.PathOf("b.bin"))}))
             Dim drop As New DataObject(DataFormats.FileDrop, New String() {tf.PathOf("a.txt")})
             Ui.Raise(list, "OnDragDrop", New DragEventArgs(drop, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+            ' The hidden file is neither listed nor reported.
             Assert.Equal("d.txt,alpha,b.bin,a.txt", Names(list))
             Assert.Equal(4, added)
         End Using
@@ -73,6 +74,7 @@ Public Class ExpListTests
     Public Sub ExtensionsKeepFoldersAndMatchingFilesOnly()
         Using tf As New TestFolder, f As New Form
             Dim list As ExpList = ShowList(f)
+            ' Two filters of one extension list a file once.
             list.Extensions = New String() {"*.txt", "TXT"}
             list.AddItems(New CShItem(tf.Root).GetItems())
             list.AddItem(tf.PathOf("b.bin"))
@@ -87,6 +89,7 @@ Public Class ExpListTests
             Dim list As ExpList = ShowList(f)
             list.FilesOnly = True
             list.SubFolders = True
+            ' Each folder given adds its files, those of its subfolders first.
             list.AddItems(New ArrayList({New CShItem(tf.PathOf("alpha")), New CShItem(tf.Root)}))
             Assert.Equal("c.txt,a.txt,b.bin,d.txt", Names(list))
         End Using
@@ -131,6 +134,7 @@ Public Class ExpListTests
             Dim seen As New List(Of String)
             AddHandler list.BeforeSort, Sub(s, e) seen.Add("before " & e.Column.Text & " " & e.SortOrder.ToString())
             AddHandler list.AfterSort, Sub(s, e) seen.Add("after " & e.Column.Text & " " & e.SortOrder.ToString())
+            ' By date, folders above files in both orders; BeforeSort carries the order asked for.
             Ui.Raise(list, "OnColumnClick", New ColumnClickEventArgs(3))
             Assert.Equal("alpha,beta,b.bin,d.txt,a.txt", Names(list))
             Ui.Raise(list, "OnColumnClick", New ColumnClickEventArgs(3))
@@ -145,6 +149,7 @@ Public Class ExpListTests
     Public Sub GroupByColumnOrdersByGroupAndClearGroupsUndoesIt()
         Using tf As New TestFolder, f As New Form
             Dim list As ExpList = ShowFolder(f, tf)
+            ' Never sorted: grouped by type, without folders first.
             list.GroupByColumn(2)
             Assert.Equal("b.bin,alpha,beta,a.txt,d.txt", Names(list))
             Assert.True(list.Grouped)
