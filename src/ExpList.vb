@@ -786,7 +786,7 @@ Public Class ExpList
         End If
 
         ' Group assignments are tied to item positions, so groups are removed before the insert
-        ' and rebuilt from the grouping column afterwards.
+        ' and rebuilt from m_sortColumn afterwards.
         Dim isInGroups As Boolean = m_showInGroups.Checked
         If isInGroups Then ClearGroups()
 
@@ -797,7 +797,7 @@ Public Class ExpList
         Items.Add(itemToAdd)
         ' Hidden items that are shown at all are drawn in the Cut state, so they appear dimmed.
         If item.IsHidden Then itemToAdd.State = ExpListItemState.Cut
-        If isInGroups Then GroupByColumn(m_groupingColumn)
+        If isInGroups Then GroupByColumn(m_sortColumn)
 
         If hadParent Then Me.Parent.Cursor = oldCursor
 
@@ -843,7 +843,7 @@ Public Class ExpList
             If shItem.IsHidden Then newItem.State = ExpListItemState.Cut
         Next
 
-        If isInGroups Then GroupByColumn(m_groupingColumn)
+        If isInGroups Then GroupByColumn(m_sortColumn)
         If hadParent Then Me.Parent.Cursor = oldCursor
 
         RaiseEvent ItemsAdded(Me, New ExpListItemsAddedEventArgs(added))
@@ -1453,7 +1453,6 @@ Public Class ExpList
         'so i just went about it another way by using sendmessage to change the drawing style
 
         Dim col As ExpListColumn = Columns(columnIndex)
-        m_groupingColumn = columnIndex
         Dim colType As ExpListColumnType = col.ColumnType
 
         Dim groupNames As New ArrayList
@@ -1509,11 +1508,10 @@ Public Class ExpList
     Public Sub ClearGroups()
 
         SendMessage(Me.Handle, LVM_REMOVEALLGROUPS, 0, 0)
-        ' A list never sorted keeps the order of its groups.
-        If m_sortColumn > -1 Then
-            Me.ListViewItemSorter = New ExpListComparer(Columns(m_sortColumn), m_sortOrder, True, False)
-            Me.Sort()
-        End If
+        ' m_sortColumn must be a valid column index here. Columns(m_sortColumn) is read without a
+        ' range check.
+        Me.ListViewItemSorter = New ExpListComparer(Columns(m_sortColumn), m_sortOrder, True, False)
+        Me.Sort()
         m_showInGroups.Checked = False
         Me.Refresh()
 

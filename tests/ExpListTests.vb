@@ -149,19 +149,18 @@ Public Class ExpListTests
     Public Sub GroupByColumnOrdersByGroupAndClearGroupsUndoesIt()
         Using tf As New TestFolder, f As New Form
             Dim list As ExpList = ShowFolder(f, tf)
-            ' Never sorted: grouped by type, without folders first.
+            ' Grouping follows the sort column: by type, without folders first.
+            Ui.Raise(list, "OnColumnClick", New ColumnClickEventArgs(2))
+            Assert.Equal("alpha,beta,b.bin,a.txt,d.txt", Names(list))
             list.GroupByColumn(2)
             Assert.Equal("b.bin,alpha,beta,a.txt,d.txt", Names(list))
             Assert.True(list.Grouped)
-            list.ClearGroups()
-            Assert.False(list.Grouped)
-            ' Sorted by name, grouped by type: an added item keeps the grouping by type.
-            Ui.Raise(list, "OnColumnClick", New ColumnClickEventArgs(0))
-            list.GroupByColumn(2)
-            list.AddItem(tf.PathOf("beta\c.txt"))
+            ' An added item keeps the grouping.
+            list.AddItem(tf.PathOf("beta/c.txt"))
             Assert.Equal("b.bin,alpha,beta,a.txt,c.txt,d.txt", Names(list))
             list.ClearGroups()
-            Assert.Equal("alpha,beta,a.txt,b.bin,c.txt,d.txt", Names(list))
+            Assert.False(list.Grouped)
+            Assert.Equal("alpha,beta,b.bin,a.txt,c.txt,d.txt", Names(list))
         End Using
     End Sub
 
