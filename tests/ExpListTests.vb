@@ -22,14 +22,6 @@ Public Class ExpListTests
         Return list
     End Function
 
-    Private Shared Function Names(ByVal list As ExpList) As String
-        Dim s As New List(Of String)
-        For Each item As ExpListItem In list.Items
-            s.Add(item.Text)
-        Next
-        Return String.Join(",", s)
-    End Function
-
     Private Shared Sub SelectOnly(ByVal list As ExpList, ParamArray names() As String)
         For Each item As ExpListItem In list.Items
             item.Selected = Array.IndexOf(names, item.Text) > -1

@@ -3,14 +3,6 @@
 ''' hidden files, and the click sound on activation.
 ''' </summary>
 Public Class ShellTests
-    Private Shared Function Names(ByVal list As ExpList) As String
-        Dim text As New List(Of String)
-        For Each item As ExpListItem In list.Items
-            text.Add(item.Text)
-        Next
-        Return String.Join(",", text)
-    End Function
-
     <Fact>
     Public Sub ComboOffersDesktopMyComputerRootAndHome()
         Using f As New Form, tf As New TestFolder

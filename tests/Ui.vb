@@ -15,6 +15,17 @@ Public Module Ui
     End Sub
 
     ''' <summary>
+    ''' The texts of a list's items, in order, joined by ",".
+    ''' </summary>
+    Public Function Names(ByVal list As ExpList) As String
+        Dim text As New List(Of String)
+        For Each item As ExpListItem In list.Items
+            text.Add(item.Text)
+        Next
+        Return String.Join(",", text)
+    End Function
+
+    ''' <summary>
     ''' A shown Browser in a form, on the folder given.
     ''' </summary>
     Public Function ShowBrowser(ByVal form As Form, ByVal folder As String) As Browser
