@@ -65,7 +65,7 @@ Public Class ExpCombo
 
     <Browsable(False)> Public ReadOnly Property SelectedFolder() As ExpComboItem
         Get
-            Return CType(MyBase.SelectedItem, ExpComboItem)
+            Return SelectedItem
         End Get
     End Property
 

@@ -84,16 +84,7 @@ Public Class CShItem
             ElseIf m_path = MyComputerPath Then
                 list.Add(New CShItem("/"))
             ElseIf m_isFolder Then
-                Try
-                    For Each dir As String In Directory.GetDirectories(m_path)
-                        list.Add(New CShItem(dir))
-                    Next
-                Catch ex As UnauthorizedAccessException
-                    list.Clear()
-                Catch ex As IOException
-                    list.Clear()
-                End Try
-                list.Sort()
+                list = ReadItems(AddressOf Directory.GetDirectories)
             End If
             m_directories = list
         End If
@@ -104,19 +95,25 @@ Public Class CShItem
     ''' the files of this folder, read fresh each call
     ''' </summary>
     Public Function GetFiles() As ArrayList
+        If m_isFolder AndAlso Not m_isVirtual Then Return ReadItems(AddressOf Directory.GetFiles)
+        Return New ArrayList
+    End Function
+
+    ''' <summary>
+    ''' the entries that read lists for this folder, as sorted CShItems; none if it can't be read
+    ''' </summary>
+    Private Function ReadItems(ByVal read As Func(Of String, String())) As ArrayList
         Dim list As New ArrayList
-        If m_isFolder AndAlso Not m_isVirtual Then
-            Try
-                For Each file As String In Directory.GetFiles(m_path)
-                    list.Add(New CShItem(file))
-                Next
-            Catch ex As UnauthorizedAccessException
-                list.Clear()
-            Catch ex As IOException
-                list.Clear()
-            End Try
-            list.Sort()
-        End If
+        Try
+            For Each entry As String In read(m_path)
+                list.Add(New CShItem(entry))
+            Next
+        Catch ex As UnauthorizedAccessException
+            list.Clear()
+        Catch ex As IOException
+            list.Clear()
+        End Try
+        list.Sort()
         Return list
     End Function
 
