@@ -22,12 +22,6 @@ Public Class ExpListTests
         Return list
     End Function
 
-    Private Shared Sub SelectOnly(ByVal list As ExpList, ParamArray names() As String)
-        For Each item As ExpListItem In list.Items
-            item.Selected = Array.IndexOf(names, item.Text) > -1
-        Next
-    End Sub
-
     ' The entry of a menu with the text shown (without its "&").
     Private Shared Function Entry(ByVal menu As Menu, ByVal text As String) As MenuItem
         For Each item As MenuItem In menu.MenuItems
@@ -39,11 +33,6 @@ Public Class ExpListTests
     Private Shared Sub Popup(ByVal list As ExpList)
         Ui.Raise(list, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
         Ui.Raise(list.ContextMenu, "OnPopup", EventArgs.Empty)
-    End Sub
-
-    Private Shared Sub Activate(ByVal list As ExpList, ByVal name As String)
-        SelectOnly(list, name)
-        Ui.Raise(list, "OnItemActivate", EventArgs.Empty)
     End Sub
 
     <Fact>

@@ -58,10 +58,7 @@ Public Class ShellTests
     Public Sub ActivatingAFilePlaysTheClickWithoutError()
         Using f As New Form, tf As New TestFolder
             Dim b As Browser = Ui.ShowBrowser(f, tf.Root)
-            For Each item As ExpListItem In b.expLV.Items
-                item.Selected = item.Text = "a.txt"
-            Next
-            Ui.Raise(b.expLV, "OnItemActivate", EventArgs.Empty)
+            Ui.Activate(b.expLV, "a.txt")
             Assert.Equal(tf.Root.Replace("/", "\"), b.SelectedFolder.ShItem.Path)
         End Using
     End Sub

@@ -25,6 +25,20 @@ Public Module Ui
         Return String.Join(",", text)
     End Function
 
+    Public Sub SelectOnly(ByVal list As ExpList, ParamArray names() As String)
+        For Each item As ExpListItem In list.Items
+            item.Selected = Array.IndexOf(names, item.Text) > -1
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Activates the item of that name alone, as a double click does.
+    ''' </summary>
+    Public Sub Activate(ByVal list As ExpList, ByVal name As String)
+        SelectOnly(list, name)
+        Raise(list, "OnItemActivate", EventArgs.Empty)
+    End Sub
+
     ''' <summary>
     ''' A shown Browser in a form, on the folder given.
     ''' </summary>
