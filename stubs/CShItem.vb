@@ -36,6 +36,8 @@ Public Class CShItem
             End If
         End If
         m_isFolder = m_isVirtual OrElse Directory.Exists(m_path)
+        ' a file keeps the size and dates read now, as a shell item does; a new item reads them again
+        If Not m_isFolder Then m_file = New FileInfo(m_path) : m_file.Refresh()
     End Sub
 
     ''' <summary>
@@ -224,13 +226,13 @@ Public Class CShItem
     End Property
 
     ''' <summary>
-    ''' file size in bytes; a disk's total size; 0 for other folders
+    ''' file size in bytes, as read when the item was made; a disk's total size; 0 for other folders
     ''' </summary>
     Public ReadOnly Property Length() As Long
         Get
             If IsDisk Then Return New DriveInfo(m_path).TotalSize
             If m_isFolder Then Return 0
-            Return New FileInfo(m_path).Length
+            Return m_file.Length
         End Get
     End Property
 
@@ -259,7 +261,7 @@ Public Class CShItem
         Get
             If m_isVirtual Then Return DateTime.MinValue
             If m_isFolder Then Return Directory.GetLastWriteTime(m_path)
-            Return File.GetLastWriteTime(m_path)
+            Return m_file.LastWriteTime
         End Get
     End Property
 
@@ -267,7 +269,7 @@ Public Class CShItem
         Get
             If m_isVirtual Then Return DateTime.MinValue
             If m_isFolder Then Return Directory.GetCreationTime(m_path)
-            Return File.GetCreationTime(m_path)
+            Return m_file.CreationTime
         End Get
     End Property
 #End Region
@@ -280,6 +282,7 @@ Public Class CShItem
     Private m_displayName As String
     Private m_isVirtual As Boolean
     Private m_isFolder As Boolean
+    Private m_file As FileInfo
     Private m_directories As ArrayList
 #End Region
 

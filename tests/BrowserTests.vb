@@ -75,6 +75,8 @@ Public Class BrowserTests
             Edit(b, "a.txt", "z.txt")
             Assert.True(File.Exists(t.PathOf("z.txt")))
             Assert.False(File.Exists(t.PathOf("a.txt")))
+            ' Until the list is reloaded, the renamed file's item still sorts by Size.
+            b.SortByColumn(1, SortOrder.Ascending)
         End Using
     End Sub
 
