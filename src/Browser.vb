@@ -451,6 +451,8 @@ Public Class Browser
                         Exit For 'Exit the For loop if item is found
                     End If
                 Next
+                ' The edit begun above goes on; the list's own setting comes back.
+                expLV.LabelEdit = labelEdit
             Else
                 MessageBox.Show(rm.GetString("CouldNotCreateFolder") + vbCrLf + nFolder, rm.GetString("Error"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
@@ -529,7 +531,7 @@ Public Class Browser
 
     Private Sub btnView_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnView.Click
         ' The menu opens just below the button.
-        Me.viewMenu.Show(Me.btnView, New System.Drawing.Point(0, Me.btnView.Top + Me.btnView.Height))
+        Me.viewMenu.Show(Me.btnView, New System.Drawing.Point(0, Me.btnView.Height))
     End Sub
 
     ''' <summary>
@@ -863,7 +865,6 @@ Public Class Browser
 
                     If allFound Then
                         CType(Me.expCB, ComboBox).SelectedIndex = expCB.Items.IndexOf(PrevFolder)
-                        Exit Function
                     End If
 
                     ' Each missing level is looked up among the previous folder's subdirectories
@@ -888,7 +889,7 @@ Public Class Browser
                             startdir = expCB.StartUpDirectory
                             expCB.RootDirectory = expCB.RootDirectory
                             expCB.StartUpDirectory = startdir
-                            Exit Function
+                            Return New System.Drawing.Size(100, 100)
                         End Try
                     Next
 
@@ -967,7 +968,7 @@ Public Class Browser
 
                 Me.expLV.StartUpColumns = C
 
-                Dim col() As String = CType(regkey.GetValue("ColumnWidths", New String() {"0", "1", "2", "3"}), String())
+                Dim col() As String = CType(regkey.GetValue("ColumnWidths", New String() {}), String())
                 For i = 0 To col.Length - 1
                     Me.expLV.Columns(i).Width = CInt(col(i))
                 Next
@@ -1006,7 +1007,6 @@ Public Class Browser
 
                         If allFound Then
                             CType(Me.expCB, ComboBox).SelectedIndex = expCB.Items.IndexOf(PrevFolder)
-                            Exit Function
                         End If
 
                         ' Continues from the first unmatched position that Exit For left in i.
@@ -1029,7 +1029,7 @@ Public Class Browser
                                 startdir = expCB.StartUpDirectory
                                 expCB.RootDirectory = expCB.RootDirectory
                                 expCB.StartUpDirectory = startdir
-                                Exit Function
+                                Return New System.Drawing.Size(100, 100)
                             End Try
                         Next
 
@@ -1116,6 +1116,7 @@ Public Class Browser
         m_backList.Add(expCB.SelectedItem)
 
         CheckButtons()
+        Return True
     End Function
 
     'Selects the UpOne folder of the current selected one in the ComboBox

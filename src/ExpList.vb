@@ -536,6 +536,8 @@ Public Class ExpList
     Private Sub SetUpColumns(ByVal columnTypes() As ExpListColumnType)
 
         Columns.Clear()
+        ' The new columns below bring entries of their own into the column header menu.
+        columnContextMenu.MenuItems.Clear()
 
         m_columnHeaderName = New ExpListColumn(Me, ExpListColumnType.Name, _
                                 Array.IndexOf(columnTypes, ExpListColumnType.Name))
@@ -672,9 +674,10 @@ Public Class ExpList
         ' A string with no % is returned unchanged without building an encoding.
         If url.LastIndexOf("%"c) = -1 Then Return url
         Dim res As String
+        Dim start As Integer = 0
 
         While True
-            Dim index As Integer = url.IndexOf("%"c)
+            Dim index As Integer = url.IndexOf("%"c, start)
             If index = -1 Then Exit While
             res = "&H" & url.Substring(index + 1, 2)
 
@@ -682,9 +685,10 @@ Public Class ExpList
             ' example, "a%20b" becomes "a b" and "%E9" becomes "é". Every % must be followed by
             ' two hex digits, or the CByte conversion of "&H.." throws.
             res = System.Text.Encoding.GetEncoding("ISO-8859-1").GetString(New Byte() {CByte(res)})
-            ' Replace rewrites every occurrence of the same escape at once. The loop then
-            ' continues with the next remaining % until none are left.
-            url = url.Replace("%" & url.Substring(index + 1, 2), res)
+            ' Only this escape is replaced, and the search goes on after the character it gave,
+            ' so a decoded "%" is not decoded again.
+            url = url.Substring(0, index) & res & url.Substring(index + 3)
+            start = index + 1
         End While
 
         Return url
@@ -1083,7 +1087,7 @@ Public Class ExpList
 
         BeginUpdate()
 
-        RaiseEvent BeforeSort(Me, New ExpListSortEventArgs(order, Columns(columnIndex)))
+        RaiseEvent BeforeSort(Me, New ExpListSortEventArgs(order, If(columnIndex < 0, Nothing, Columns(columnIndex))))
         Dim i As Integer
         For i = 0 To Columns.Count - 1
             Dim col As ExpListColumn = Columns(i)
@@ -1095,6 +1099,8 @@ Public Class ExpList
         Next
 
         If columnIndex < 0 Then
+            If hadParent Then Me.Parent.Cursor = oldCursor
+            EndUpdate()
             Return
         Else
             m_showInGroups.Enabled = True
@@ -1134,6 +1140,15 @@ Public Class ExpList
         ' at once.
         System.Threading.Thread.Sleep(m_columnHeaderImageDelay)
         m_columnHeaderImageDelay = 0
+        ' The header and the image list belong to the list's thread, so the arrows are set there.
+        ' A list disposed in the meantime gets none.
+        If Me.InvokeRequired Then
+            Try
+                Me.BeginInvoke(New MethodInvoker(AddressOf SetSortIcon))
+            Catch ex As InvalidOperationException
+            End Try
+            Return
+        End If
         Dim lvc As New LVCOLUMN
 
         Dim iconIndex As Integer
@@ -1508,6 +1523,7 @@ Public Class ExpList
     Public Sub ClearGroups()
 
         SendMessage(Me.Handle, LVM_REMOVEALLGROUPS, 0, 0)
+        SendMessage(Me.Handle, LVM_ENABLEGROUPVIEW, 0, 0)
         ' m_sortColumn must be a valid column index here. Columns(m_sortColumn) is read without a
         ' range check.
         Me.ListViewItemSorter = New ExpListComparer(Columns(m_sortColumn), m_sortOrder, True, False)

@@ -129,8 +129,7 @@ Public Class ExpListColumnCollection
                 item.SubItems(Me.IndexOf(column)).Text = ""
             Next
             m_owner.sortMenu.MenuItems.Remove(column.SortMenuItem)
-            ' This empties the whole column context menu, not only this column's entry.
-            m_owner.columnContextMenu.MenuItems.Clear()
+            column.ContextMenuItem.Checked = False
         Next
         ' The base collection is cleared after the loop, because clearing it inside the For Each
         ' would change the collection being enumerated.

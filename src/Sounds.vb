@@ -12,6 +12,8 @@ Public Class Sounds
     Private Const SND_MEMORY As Integer = &H4
 
     Private Shared m_silent As Boolean = False
+    ' The sound playing reads its buffer after Click has returned, so it stays pinned until the next.
+    Private Shared m_playing As GCHandle
     Public Shared Property Silent() As Boolean
         Get
             Return m_silent
@@ -36,9 +38,14 @@ Public Class Sounds
         ' stream.
         buffer = New Byte(CInt(stream.Length)) {}
         stream.Read(buffer, 0, Int(CInt(stream.Length)))
+        stream.Close()
         ' SND_MEMORY plays directly from the buffer. SND_ASYNC returns without waiting for
         ' playback.
+        Dim played As GCHandle = m_playing
+        m_playing = GCHandle.Alloc(buffer, GCHandleType.Pinned)
         PlaySound(buffer, IntPtr.Zero, SND_ASYNC Or SND_MEMORY)
+        ' A new sound stops the one before it, whose buffer is then let go.
+        If played.IsAllocated Then played.Free()
     End Sub
 
 End Class

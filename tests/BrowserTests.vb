@@ -175,8 +175,8 @@ Public Class BrowserTests
     End Sub
 
     ''' <summary>
-    ''' A sort draws its header arrows on a thread of its own, after LoadState's 100 ms; that thread
-    ''' reads the list's Handle, so the list must not be disposed before it has run.
+    ''' A sort sets its header arrows from a thread of its own, after LoadState's 100 ms; by then
+    ''' the list is disposed, and gets none.
     ''' </summary>
     Private Shared Sub LetSortIconsDraw()
         Thread.Sleep(500)
@@ -194,17 +194,14 @@ Public Class BrowserTests
     Public Sub SaveStateThenLoadStateRestoresThroughXml()
         Using t As New TestFolder, f As New Form
             Dim b As Browser = Ui.ShowBrowser(f, t.Root)
-            Try
-                SetState(b, t)
-                b.SaveState(t.PathOf("state.xml"))
-                ChangeState(b, t)
-                Assert.Equal(b.Size, b.LoadState(t.PathOf("state.xml")))
-                AssertState(b, t)
-                Assert.Throws(Of ApplicationException)(Sub() b.SaveState(t.PathOf("state.txt")))
-            Finally
-                LetSortIconsDraw()
-            End Try
+            SetState(b, t)
+            b.SaveState(t.PathOf("state.xml"))
+            ChangeState(b, t)
+            Assert.Equal(b.Size, b.LoadState(t.PathOf("state.xml")))
+            AssertState(b, t)
+            Assert.Throws(Of ApplicationException)(Sub() b.SaveState(t.PathOf("state.txt")))
         End Using
+        LetSortIconsDraw()
     End Sub
 
     <Fact>
@@ -222,9 +219,9 @@ Public Class BrowserTests
                 AssertState(b, t)
             Finally
                 DeleteKey(name)
-                LetSortIconsDraw()
             End Try
         End Using
+        LetSortIconsDraw()
     End Sub
 
     <Fact>
@@ -257,6 +254,12 @@ Public Class BrowserTests
                     Assert.DoesNotContain(item.ShItem.Path, paths)
                     paths.Add(item.ShItem.Path)
                 Next
+
+                ' A key with nothing saved keeps the columns' own widths.
+                Using empty As RegistryKey = Registry.CurrentUser.CreateSubKey(KeyRoot & "\" & name & "\empty")
+                    b.LoadState(empty)
+                End Using
+                Assert.Equal(130, b.ListViewColumns(0).Width)
             Finally
                 DeleteKey(name)
             End Try

@@ -112,6 +112,9 @@ Public Class ExpListTests
     Public Sub HeaderClickSortsThenReversesFoldersFirst()
         Using tf As New TestFolder, f As New Form
             Dim list As ExpList = ShowFolder(f, tf)
+            ' -1 sorts by no column, and the list is left as it was found.
+            list.SortByColumn(-1, SortOrder.None)
+            Assert.Equal(Cursors.Default, f.Cursor)
             Dim seen As New List(Of String)
             AddHandler list.BeforeSort, Sub(s, e) seen.Add("before " & e.Column.Text & " " & e.SortOrder.ToString())
             AddHandler list.AfterSort, Sub(s, e) seen.Add("after " & e.Column.Text & " " & e.SortOrder.ToString())
@@ -123,7 +126,24 @@ Public Class ExpListTests
             Assert.Equal(3, list.SortColumn)
             Assert.Equal(SortOrder.Descending, list.SortOrder)
             Assert.Equal("before Modified Ascending,after Modified Ascending,before Modified Descending,after Modified Descending", String.Join(",", seen))
+
+            ' The header arrows are set on the list's own thread.
+            Control.CheckForIllegalCrossThreadCalls = True
+            Try
+                list.SortByColumn(0, SortOrder.Ascending)
+                For i As Integer = 1 To 20
+                    Thread.Sleep(10)
+                    Application.DoEvents()
+                Next
+            Finally
+                Control.CheckForIllegalCrossThreadCalls = False
+            End Try
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub DecodeURLDecodesEachEscapeOnce()
+        Assert.Equal("a%41 b%", ExpList.DecodeURL("a%2541%20b%25"))
     End Sub
 
     <Fact>
@@ -157,6 +177,13 @@ Public Class ExpListTests
             Assert.Equal("Name,Type,Modified,Size", String.Join(",", list.Columns.Cast(Of ColumnHeader).Select(Function(c) c.Text)))
             Assert.Equal("1 KB", list.Items(2).SubItems(3).Text)
             Assert.True(size.Checked)
+
+            ' Cleared columns can be shown again through the menu, which holds one entry a type.
+            list.Columns.Clear()
+            size.PerformClick()
+            Assert.Equal("Size", list.Columns(0).Text)
+            list.StartUpColumns = New ExpListColumnType() {ExpListColumnType.Name}
+            Assert.Equal(7, list.columnContextMenu.MenuItems.Count)
         End Using
     End Sub
 
