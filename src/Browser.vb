@@ -492,20 +492,19 @@ Public Class Browser
 
         Try
             If x.IsFolder Then
-                Directory.Move(x.Path.ToString, newPath + text)
+                Directory.Move(x.Path, newPath + text)
             ElseIf x.IsFileSystem Then
                 ' When the shown name differs from the file name, only the shown part is replaced.
                 ' Example: "a.txt" shown as "a" and renamed to "b" becomes "b.txt".
                 If oName = x.DisplayName Then
-                    File.Move(x.Path.ToString, newPath + text)
+                    File.Move(x.Path, newPath + text)
                 Else
                     text = oName.Replace(x.DisplayName, text)
-                    File.Move(x.Path.ToString, newPath + text)
+                    File.Move(x.Path, newPath + text)
                 End If
             End If
 
             'Make sure the ListView is reloaded when the label edit is done.
-            Dim newFileName As String = path
             expLV.m_ListNeedsReloading = True
         Catch ex As Exception
             MessageBox.Show(ex.Message, rm.GetString("Error"), MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -773,7 +772,6 @@ Public Class Browser
         regKey.SetValue("Width", Me.Width)
         regKey.SetValue("Height", Me.Height)
 
-        Dim dtSize = New DataTable("Size")
         regKey.SetValue("SortingColumn", Me.expLV.SortColumn)
         ' SortOrder is an enum rather than an Int32, so it is stored as its text name, which
         ' LoadState compares with "descending". Grouped is likewise stored as "True" or "False".
@@ -864,7 +862,7 @@ Public Class Browser
                     Next
 
                     If allFound Then
-                        CType(Me.expCB, ComboBox).SelectedIndex = expCB.Items.IndexOf(PrevFolder)
+                        Me.expCB.SelectedIndex = expCB.Items.IndexOf(PrevFolder)
                     End If
 
                     ' Each missing level is looked up among the previous folder's subdirectories
@@ -893,7 +891,7 @@ Public Class Browser
                         End Try
                     Next
 
-                    CType(Me.expCB, ComboBox).SelectedIndex = expCB.Items.IndexOf(PrevFolder)
+                    Me.expCB.SelectedIndex = expCB.Items.IndexOf(PrevFolder)
                 End If
             End If
 
@@ -1006,14 +1004,14 @@ Public Class Browser
                         Next
 
                         If allFound Then
-                            CType(Me.expCB, ComboBox).SelectedIndex = expCB.Items.IndexOf(PrevFolder)
+                            Me.expCB.SelectedIndex = expCB.Items.IndexOf(PrevFolder)
                         End If
 
                         ' Continues from the first unmatched position that Exit For left in i.
                         For i = i To sel.Length
                             Try
                                 NextFolder = Nothing
-                                nextString = CStr(sel(sel.Length - i))
+                                nextString = sel(sel.Length - i)
                                 Dim x As CShItem
 
                                 For Each x In PrevFolder.ShItem.GetDirectories(True)
@@ -1033,7 +1031,7 @@ Public Class Browser
                             End Try
                         Next
 
-                        CType(Me.expCB, ComboBox).SelectedIndex = expCB.Items.IndexOf(PrevFolder)
+                        Me.expCB.SelectedIndex = expCB.Items.IndexOf(PrevFolder)
                     End If
                 End If
             End If
@@ -1130,7 +1128,7 @@ Public Class Browser
         If m_fowardList.Count > 0 Then
             ' As in Back, the flag keeps the selection handler from clearing the forward list.
             m_navigate = True
-            expCB.SelectedIndex = expCB.Items.IndexOf(CType(m_fowardList(m_fowardList.Count - 1), ExpComboItem))
+            expCB.SelectedIndex = expCB.Items.IndexOf(m_fowardList(m_fowardList.Count - 1))
             ' The item is removed only after selecting, because the handler has already pushed it
             ' onto the back list. CheckButtons runs again because the handler saw the old forward
             ' count.
@@ -1154,7 +1152,7 @@ Public Class Browser
             ' and would otherwise clear the forward list that was just filled.
             m_navigate = True
 
-            Dim index As Integer = expCB.Items.IndexOf(CType(m_backList(m_backList.Count - 1), ExpComboItem))
+            Dim index As Integer = expCB.Items.IndexOf(m_backList(m_backList.Count - 1))
 
             If index <> -1 Then
                 expCB.SelectedIndex = index

@@ -491,8 +491,6 @@ Public Class ExpList
     Private m_columnHeaderModifyDate As ExpListColumn
     Private m_columnHeaderCreatedDate As ExpListColumn
 
-    Private testTime As DateTime
-
 #End Region
 
 #Region " Sort and filter Options "
@@ -897,7 +895,6 @@ Public Class ExpList
                         Exit For
                     End If
                 Next
-                Dim fi As System.IO.FileInfo = Nothing
             End If
         Next
 
@@ -1163,7 +1160,7 @@ Public Class ExpList
 
         Dim hwnd As IntPtr = SendMessage(Me.Handle, LVM_GETHEADER, 0, 0)
 
-        Dim img As IntPtr = SendMessage(hwnd, HDM_SETIMAGELIST, 0, images.Handle.ToInt32)
+        SendMessage(hwnd, HDM_SETIMAGELIST, 0, images.Handle.ToInt32)
         Dim bRightAlign As Boolean
         For i As Integer = 0 To Me.Columns.Count - 1
 
@@ -1194,7 +1191,7 @@ Public Class ExpList
                 lvc.fmt = lvc.fmt Or LVCFMT_IMAGE Or LVCF_BITMAP_ON_RIGHT
             End If
 
-            img = SendMessage(Me.Handle, LVM_SETCOLUMN, i, lvc)
+            SendMessage(Me.Handle, LVM_SETCOLUMN, i, lvc)
         Next
 
     End Sub
@@ -1209,7 +1206,6 @@ Public Class ExpList
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             Dim files() As String = CType(e.Data.GetData(DataFormats.FileDrop), String())
 
-            Dim droppedItems As New ArrayList
             For i As Integer = 0 To files.Length - 1
                 AddItem(files(i))
             Next
@@ -1477,7 +1473,6 @@ Public Class ExpList
         If hadparent Then Me.Parent.Cursor = Cursors.WaitCursor
         BeginUpdate()
         Dim i As Integer
-        Dim res As Boolean
 
         Dim itemGroupIndice As New ArrayList
 

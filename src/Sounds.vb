@@ -37,7 +37,7 @@ Public Class Sounds
         ' In VB, New Byte(n) holds n + 1 elements, so the buffer is one byte longer than the
         ' stream.
         buffer = New Byte(CInt(stream.Length)) {}
-        stream.Read(buffer, 0, Int(CInt(stream.Length)))
+        stream.Read(buffer, 0, CInt(stream.Length))
         stream.Close()
         ' SND_MEMORY plays directly from the buffer. SND_ASYNC returns without waiting for
         ' playback.
