@@ -703,10 +703,10 @@ Public Class Browser
         dsState.Tables.Add(dtSize)
         dtSize.Columns.Add(dcWidth2)
         dtSize.Columns.Add(dcheight)
-        Dim drView2 = dtSize.NewRow
-        drView2(0) = Me.Width
-        drView2(1) = Me.Height
-        dtSize.Rows.Add(drView2)
+        Dim drSize = dtSize.NewRow
+        drSize(0) = Me.Width
+        drSize(1) = Me.Height
+        dtSize.Rows.Add(drSize)
 
         Dim dtSorting = New DataTable("Sorting")
         Dim dcSort = New DataColumn("ColumnIndex")
@@ -716,14 +716,14 @@ Public Class Browser
         dtSorting.Columns.Add(dcSort)
         dtSorting.Columns.Add(dcOrder)
         dtSorting.Columns.Add(dcGroup)
-        Dim drView3 = dtSorting.NewRow
-        drView3(0) = Me.expLV.SortColumn
+        Dim drSorting = dtSorting.NewRow
+        drSorting(0) = Me.expLV.SortColumn
         ' The column holds text, so the order is stored by name, such as "Descending", and
         ' compared in lower case on load.
-        drView3(1) = Me.expLV.SortOrder
-        drView3(2) = Me.expLV.Grouped
+        drSorting(1) = Me.expLV.SortOrder
+        drSorting(2) = Me.expLV.Grouped
 
-        dtSorting.Rows.Add(drView3)
+        dtSorting.Rows.Add(drSorting)
 
         dsState.WriteXml(xmlFile)
     End Sub
@@ -754,20 +754,20 @@ Public Class Browser
 
         i = 0
         Dim exc As ExpListColumn
-        Dim dcWidth2 As String()
-        Dim ddType As String()
+        Dim columnWidths As String()
+        Dim columnTypes As String()
 
         For Each exc In Me.expLV.Columns
-            ReDim Preserve dcWidth2(i)
-            ReDim Preserve ddType(i)
-            dcWidth2(i) = CStr(exc.Width)
-            ddType(i) = CStr(CInt(exc.ColumnType))
+            ReDim Preserve columnWidths(i)
+            ReDim Preserve columnTypes(i)
+            columnWidths(i) = CStr(exc.Width)
+            columnTypes(i) = CStr(CInt(exc.ColumnType))
 
             i += 1
         Next
 
-        regKey.SetValue("ColumnWidths", dcWidth2)
-        regKey.SetValue("ColumnTypes", ddType)
+        regKey.SetValue("ColumnWidths", columnWidths)
+        regKey.SetValue("ColumnTypes", columnTypes)
 
         regKey.SetValue("Width", Me.Width)
         regKey.SetValue("Height", Me.Height)
@@ -791,12 +791,12 @@ Public Class Browser
             dsState.ReadXml(xmlFile)
 
             If loadView Then
-                Dim temp As Object = dsState.Tables("View").Rows(0).Item(0)
+                Dim savedView As Object = dsState.Tables("View").Rows(0).Item(0)
 
                 ' Any stored text other than LargeIcon or List falls back to Details.
-                If (temp = "LargeIcon") Then
+                If (savedView = "LargeIcon") Then
                     Me.expLV.View = View.LargeIcon
-                ElseIf (temp = "List") Then
+                ElseIf (savedView = "List") Then
                     Me.expLV.View = View.List
                 Else
                     Me.expLV.View = View.Details
@@ -942,10 +942,10 @@ Public Class Browser
             If loadView Then
                 ' Every value has a default, so a key with no saved state still loads: Details
                 ' view, first column sorted ascending, and a 250×250 size.
-                Dim temp As Object = regkey.GetValue("ViewStyle", "Details")
-                If (temp = "LargeIcon") Then
+                Dim savedView As Object = regkey.GetValue("ViewStyle", "Details")
+                If (savedView = "LargeIcon") Then
                     Me.expLV.View = View.LargeIcon
-                ElseIf (temp = "List") Then
+                ElseIf (savedView = "List") Then
                     Me.expLV.View = View.List
                 Else
                     Me.expLV.View = View.Details
@@ -958,13 +958,13 @@ Public Class Browser
             If loadColumnWidth Then
                 ' The default column types are the enum values 0 to 3.
                 Dim colT() As String = CType(regkey.GetValue("ColumnTypes", New String() {"0", "1", "2", "3"}), String())
-                Dim C() As ExpListColumnType
+                Dim columnTypes() As ExpListColumnType
                 For i = 0 To colT.Length - 1
-                    ReDim Preserve C(i)
-                    C(i) = CType(CInt(colT(i)), ExpListColumnType)
+                    ReDim Preserve columnTypes(i)
+                    columnTypes(i) = CType(CInt(colT(i)), ExpListColumnType)
                 Next
 
-                Me.expLV.StartUpColumns = C
+                Me.expLV.StartUpColumns = columnTypes
 
                 Dim col() As String = CType(regkey.GetValue("ColumnWidths", New String() {}), String())
                 For i = 0 To col.Length - 1

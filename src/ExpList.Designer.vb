@@ -47,7 +47,7 @@ Partial Class ExpList
         SetupImageList()
         ' SetupContextMenu also makes the default context menu the current one.
         SetupContextMenu()
-        AddHandler Me.ItemActivate, AddressOf lv1_ItemActivate
+        AddHandler Me.ItemActivate, AddressOf ExpList_ItemActivate
     End Sub
 
     Private m_components As System.ComponentModel.IContainer

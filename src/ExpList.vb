@@ -659,11 +659,11 @@ Public Class ExpList
     End Sub
 
     Private Sub SetupImageList()
-        Dim m_resources As New System.Resources.ResourceManager(GetType(ExpList))
+        Dim resources As New System.Resources.ResourceManager(GetType(ExpList))
         Me.images = New System.Windows.Forms.ImageList(Me.m_components)
         ' The header images are 16x16 and come from the resource stream embedded with ExpList.
         Me.images.ImageSize = New System.Drawing.Size(16, 16)
-        Me.images.ImageStream = CType(m_resources.GetObject("images.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.images.ImageStream = CType(resources.GetObject("images.ImageStream"), System.Windows.Forms.ImageListStreamer)
         Me.images.TransparentColor = System.Drawing.Color.Transparent
     End Sub
 
@@ -879,26 +879,26 @@ Public Class ExpList
 
     Public Function Filter(ByVal items As ArrayList) As ArrayList
 
-        Dim scaledItems As New ArrayList
+        Dim filteredItems As New ArrayList
         If m_filter(0).Trim = "" Then Return items
         Dim i As Integer
         For Each cSI As CShItem In items
             ' Folders always pass the filter, so navigation into subfolders still works while
             ' files are restricted.
             If cSI.IsFolder Then
-                scaledItems.Add(cSI)
+                filteredItems.Add(cSI)
             Else
                 For i = 0 To m_filter.Length - 1
                     If cSI.GetFileName.ToLower.Substring(cSI.GetFileName.LastIndexOf("."c) + 1) = _
                     m_filter(i).ToLower.Substring(m_filter(i).LastIndexOf("."c) + 1).Trim Then
-                        scaledItems.Add(cSI)
+                        filteredItems.Add(cSI)
                         Exit For
                     End If
                 Next
             End If
         Next
 
-        Return scaledItems
+        Return filteredItems
 
     End Function
 
@@ -925,7 +925,7 @@ Public Class ExpList
         
     End Sub
 
-    Private Sub lv1_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExpList_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs)
         'this should open the item that has been activated.
         Dim item As CShItem = SelectedItems(0).ShItem
         ' When opening on activate is off for this kind of item, only the event is raised, for the
@@ -1474,7 +1474,7 @@ Public Class ExpList
         BeginUpdate()
         Dim i As Integer
 
-        Dim itemGroupIndice As New ArrayList
+        Dim itemGroups As New ArrayList
 
 
         ' Old groups are dropped before new ones are inserted. Without this, the ids 0..n-1 reused
@@ -1486,11 +1486,11 @@ Public Class ExpList
 
         ' The returned list must hold one group name per item, in the order Items has after the
         ' Sort above. Item i is then put into the group found at position i.
-        itemGroupIndice = col.GetItemGroups(Items)
+        itemGroups = col.GetItemGroups(Items)
         ' The names are de-duplicated in first-seen order, and each group id is its position in
         ' groupNames. For example, item groups "A", "B", "A" give ids 0, 1, 0, and only two groups
         ' are inserted.
-        For Each s In itemGroupIndice
+        For Each s In itemGroups
             If groupNames.IndexOf(s) = -1 Then
                 groupNames.Add(s)
             End If
@@ -1501,7 +1501,7 @@ Public Class ExpList
         Next
 
         For i = 0 To Items.Count - 1
-            s = itemGroupIndice(i)
+            s = itemGroups(i)
             AddItemToGroup(i, groupNames.IndexOf(s))
         Next
 
