@@ -108,13 +108,10 @@ Public Class ExpList
     Friend Const LVM_INSERTGROUP As Integer = LVM_FIRST + 145
     Friend Const LVM_REMOVEALLGROUPS As Integer = LVM_FIRST + 160
     Friend Const LVM_SETITEM As Integer = LVM_FIRST + 6
-    ''' <summary>
-    ''' 4236 is LVM_FIRST + 140, the message that highlights the sorted column.
-    ''' </summary>
-    Friend Const LVM_SETSELECTEDCOLUMN As Integer = 4236
+    Friend Const LVM_SETSELECTEDCOLUMN As Integer = LVM_FIRST + 140
     Friend Const LVM_GETHEADER As Integer = &H101F
     Friend Const LVM_SETCOLUMN As Integer = &H101A
-    Friend Const LVM_SETEXTENDEDLISTVIEWSTYLE As Integer = &H1000 + 54
+    Friend Const LVM_SETEXTENDEDLISTVIEWSTYLE As Integer = LVM_FIRST + 54
     Friend Const WM_PAINT As Integer = &HF
     Friend Const WM_NOTIFY As Integer = &H4E
     Friend Const WM_USER As Integer = &H400
