@@ -219,8 +219,7 @@ Public Class ExpCombo
         Dim icon As Icon = SystemImageListManager.GetIcon(item.ShItem.IconIndex, True)
         e.Graphics.DrawIcon(icon, e.Bounds.Left + indent + 2, e.Bounds.Top + (e.Bounds.Height - 16) \ 2)
         icon.Dispose()
-        Dim textColor As Color = e.ForeColor
-        TextRenderer.DrawText(e.Graphics, text, e.Font, New Point(e.Bounds.Left + indent + 20, e.Bounds.Top + 2), textColor)
+        TextRenderer.DrawText(e.Graphics, text, e.Font, New Point(e.Bounds.Left + indent + 20, e.Bounds.Top + 2), e.ForeColor)
         e.DrawFocusRectangle()
     End Sub
 #End Region

@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports System.Threading
 
-' Issue 4's jobs, tried through ExpList's public API on the TestFolder tree.
+' ExpList's jobs, tried through its public API on the TestFolder tree.
 Public Class ExpListTests
 
     ' A shown, sortable list with the Browser's columns: Name, Size, Type, Modified.
