@@ -503,6 +503,8 @@ Public Class Browser
                     File.Move(x.Path, newPath + text)
                 End If
             End If
+            ' The item now stands for the new path, so its name, sorting and grouping follow it.
+            expLV.Items(e.Item).ShItem = New CShItem(newPath + text)
 
             'Make sure the ListView is reloaded when the label edit is done.
             expLV.m_ListNeedsReloading = True

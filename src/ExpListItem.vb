@@ -63,10 +63,13 @@ Public Class ExpListItem
 #End Region
 
 #Region "Properties"
-    Public ReadOnly Property ShItem() As CShItem
+    Public Property ShItem() As CShItem
         Get
             Return m_shItem
         End Get
+        Set(ByVal value As CShItem)
+            m_shItem = value
+        End Set
     End Property
 
     ''' <summary>

@@ -24,8 +24,11 @@ Public Class BrowserTests
         Ui.Raise(button, "OnClick", EventArgs.Empty)
     End Sub
 
+    ' Ends a label edit as the list view does: the item takes the new label unless it is cancelled.
     Private Shared Sub Edit(ByVal b As Browser, ByVal name As String, ByVal newName As String)
-        Ui.Raise(b.expLV, "OnAfterLabelEdit", New LabelEditEventArgs(Array.IndexOf(Names(b), name), newName))
+        Dim e As New LabelEditEventArgs(Array.IndexOf(Names(b), name), newName)
+        Ui.Raise(b.expLV, "OnAfterLabelEdit", e)
+        If Not e.CancelEdit Then b.ListViewItems(e.Item).Text = newName
     End Sub
 
     <Fact>
@@ -75,8 +78,13 @@ Public Class BrowserTests
             Edit(b, "a.txt", "z.txt")
             Assert.True(File.Exists(t.PathOf("z.txt")))
             Assert.False(File.Exists(t.PathOf("a.txt")))
-            ' Until the list is reloaded, the renamed file's item still sorts by Size.
+            ' The renamed file's item stands for z.txt: it sorts by Size and by its new name,
+            ' and a column shown from the header menu keeps the new name.
             b.SortByColumn(1, SortOrder.Ascending)
+            b.SortByColumn(0, SortOrder.Ascending)
+            Assert.Equal("z.txt", Names(b).Last())
+            b.expLV.columnContextMenu.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text.Replace("&", "") = "Created").PerformClick()
+            Assert.Equal("z.txt", Names(b).Last())
         End Using
     End Sub
 
