@@ -83,7 +83,7 @@ Public Class BrowserTests
             b.SortByColumn(1, SortOrder.Ascending)
             b.SortByColumn(0, SortOrder.Ascending)
             Assert.Equal("z.txt", Names(b).Last())
-            b.expLV.columnContextMenu.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text.Replace("&", "") = "Created").PerformClick()
+            Entry(b.expLV.columnContextMenu, "Created").PerformClick()
             Assert.Equal("z.txt", Names(b).Last())
         End Using
     End Sub

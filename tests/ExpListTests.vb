@@ -22,14 +22,6 @@ Public Class ExpListTests
         Return list
     End Function
 
-    ' The entry of a menu with the text shown (without its "&").
-    Private Shared Function Entry(ByVal menu As Menu, ByVal text As String) As MenuItem
-        For Each item As MenuItem In menu.MenuItems
-            If item.Text.Replace("&", "") = text Then Return item
-        Next
-        Throw New Exception("no menu entry " & text)
-    End Function
-
     Private Shared Sub Popup(ByVal list As ExpList)
         Ui.Raise(list, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
         Ui.Raise(list.ContextMenu, "OnPopup", EventArgs.Empty)

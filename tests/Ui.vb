@@ -14,6 +14,14 @@ Public Module Ui
         m.Invoke(target, New Object() {e})
     End Sub
 
+    ' The entry of a menu with the text shown (without its "&").
+    Public Function Entry(ByVal menu As Menu, ByVal text As String) As MenuItem
+        For Each item As MenuItem In menu.MenuItems
+            If item.Text.Replace("&", "") = text Then Return item
+        Next
+        Throw New Exception("no menu entry " & text)
+    End Function
+
     ''' <summary>
     ''' The texts of a list's items, in order, joined by ",".
     ''' </summary>
